@@ -71,6 +71,7 @@ Public Class JobTests
         Click("btnListSystemRestore")
         SelectRow(1)
         Click("btnMountSystemRestore")
+        StandInLog("explorer.exe") ' lets the explorer stand-in finish before the test's folder goes
         Click("btnUnmountSystemRestore")
         Assert.False(Directory.Exists(Path.Combine(Machine, "C") & "\HarddiskVolumeShadowCopy1"))
         Assert.True(File.Exists(Path.Combine(Machine, "GLOBALROOT", "Device", "HarddiskVolumeShadowCopy1", "Users", "Public", "notes.txt")))

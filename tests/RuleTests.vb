@@ -76,6 +76,7 @@ Public Class RuleTests
         SelectRow(0)
         Click("btnMountSystemRestore")
         Assert.True(File.Exists(Path.Combine(Path.Combine(Machine, "C") & "\HarddiskVolumeShadowCopy2", "Windows", "win.ini")))
+        Assert.Contains("HarddiskVolumeShadowCopy2", StandInLog("explorer.exe"))
     End Sub
 
     <Fact>
