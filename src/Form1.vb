@@ -498,7 +498,7 @@ Public Class Form1
         Dim inputParams As ManagementBaseObject = management_obj.GetMethodParameters("Enable")
         ' Protection state is re-read from the registry afterwards, not taken from this call's
         ' result.
-        management_obj.InvokeMethod("Enable", New Object() {inputParams})
+        management_obj.InvokeMethod("Enable", New Object() {SystemDrive})
 
         'Check Restore state
         CheckSystemRestoreState()
@@ -511,7 +511,7 @@ Public Class Form1
         Dim options As New ObjectGetOptions()
         Dim management_obj As New ManagementClass(scope, path, options)
         Dim inputParams As ManagementBaseObject = management_obj.GetMethodParameters("Disable")
-        management_obj.InvokeMethod("Disable", New Object() {inputParams})
+        management_obj.InvokeMethod("Disable", New Object() {SystemDrive})
 
         'Check Restore state
         CheckSystemRestoreState()

@@ -32,12 +32,12 @@ Namespace WindowsStandIn
     Public Class SystemRestoreProvider
         Private Const KeyName As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore"
 
-        Public Function Enable(ByVal drive As Object) As Integer
+        Public Function Enable(ByVal drive As String) As Integer
             Registry.SetValue(KeyName, "RPSessionInterval", 1)
             Return 0
         End Function
 
-        Public Function Disable(ByVal drive As Object) As Integer
+        Public Function Disable(ByVal drive As String) As Integer
             Registry.SetValue(KeyName, "RPSessionInterval", 0)
             Return 0
         End Function
