@@ -419,11 +419,6 @@ Public Class Form1
         btnDeleteSystemRestore.Enabled = False
         lvRestorePoints.Enabled = False
 
-        ' Edit registry values to allow multiple points in a 24hr period
-
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore", "RPGlobalInterval", 0)
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore", "SystemRestorePointCreationFrequency", 0)
-
         Dim sDescription As String = InputBox("Enter a name for the restore point:", "Create Restore Point", "")
 
         ' InputBox returns an empty string both for Cancel and for OK with an empty box, so both
@@ -448,6 +443,10 @@ Public Class Form1
                 sDescription = "Manually created checkpoint"
             End If
 
+            ' Edit registry values to allow multiple points in a 24hr period
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore", "RPGlobalInterval", 0)
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore", "SystemRestorePointCreationFrequency", 0)
+
             Dim oService As Object = GetObject("winmgmts:\\.\root\default:Systemrestore") 'connect to the root\default namespace
 
             ' Execute Create restore point workaround as there is no direct Managed code class for this
@@ -463,6 +462,7 @@ Public Class Form1
 
             'reset registry values
             My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore", "RPGlobalInterval", 86400)
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore", "SystemRestorePointCreationFrequency", 1440)
 
             ' This blocks the UI thread for 5 seconds before the list is refreshed.
             Threading.Thread.Sleep(5000)

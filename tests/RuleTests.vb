@@ -99,6 +99,8 @@ Public Class RuleTests
         Click("btnCreateSystemRestore")
         Assert.Equal("Restore point creation cancelled by user.", Ctl(Of TextBox)("tbStatusSystemRestore").Text)
         Assert.Equal(2, Directory.GetFiles(Path.Combine(Machine, "wmi", "root", "default", "SystemRestore")).Length)
+        Assert.NotEqual(0, Registry.GetValue(SystemRestoreKey, "RPGlobalInterval", Nothing))
+        Assert.NotEqual(0, Registry.GetValue(SystemRestoreKey, "SystemRestorePointCreationFrequency", Nothing))
     End Sub
 
     <Fact>
