@@ -536,9 +536,12 @@ Public Class Form1
                 Dim sequenceNumber As Integer = lvRestorePoints.SelectedItems(0).SubItems(1).Text
                 tbStatusSystemRestore.Text = "Restore in progress - computer will automatically reboot shortly"
 
-                oService.Restore(sequenceNumber)
-                ' Restarts with no delay right after Restore is requested.
-                System.Diagnostics.Process.Start("shutdown", "-r -t 00")
+                ' Restarts with no delay right after Restore has accepted the point (0).
+                If oService.Restore(sequenceNumber) = 0 Then
+                    System.Diagnostics.Process.Start("shutdown", "-r -t 00")
+                Else
+                    tbStatusSystemRestore.Text = "Could not restore to restore point " & sequenceNumber
+                End If
             End If
         Catch ex As Exception
             tbStatusSystemRestore.Text = ex.ToString()

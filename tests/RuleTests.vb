@@ -122,4 +122,14 @@ Public Class RuleTests
         Assert.Equal({"Warning"}, DialogCaptions)
         Assert.False(File.Exists(Path.Combine(Machine, "pending-restore")))
     End Sub
+
+    <Fact>
+    Public Sub RestoreOfAPointThatIsGoneRestartsNothing()
+        Start()
+        Click("btnListSystemRestore")
+        SelectRow(0)
+        File.Delete(Path.Combine(Machine, "wmi", "root", "default", "SystemRestore", "2"))
+        Click("btnRestoreSystemRestore")
+        Assert.Equal("Could not restore to restore point 2", Ctl(Of TextBox)("tbStatusSystemRestore").Text)
+    End Sub
 End Class
