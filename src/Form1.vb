@@ -219,6 +219,7 @@ Public Class Form1
                 lvRestorePoints.Items.Add(item)
             End If
         Next snapshotProperties
+        backupComponents.Dispose()
 
         ' Resort when items added
         Dim sort_order As SortOrder
@@ -268,6 +269,7 @@ Public Class Form1
             item.SubItems.Add(snapshotPath)
             lvRestorePoints.Items.Add(item)
         Next snapshotProperties
+        backupComponents.Dispose()
 
         ' Resort when items added
         Dim sort_order As SortOrder
@@ -553,7 +555,10 @@ Public Class Form1
         RegKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
         ' The 64-bit registry view is opened so a 32-bit build reads the same key as a 64-bit one,
         ' not the WOW6432Node copy.
-        Dim RegKeyValue As String = CType(RegKey.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore").GetValue("RPSessionInterval"), String)
+        Dim RegSubKey As Microsoft.Win32.RegistryKey = RegKey.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\SystemRestore")
+        Dim RegKeyValue As String = CType(RegSubKey.GetValue("RPSessionInterval"), String)
+        RegSubKey.Close()
+        RegKey.Close()
 
         If Not RegKeyValue Is Nothing Then
             ' A value of 1 counts as enabled and any other number as disabled. If the value is

@@ -20,6 +20,7 @@ Namespace Alphaleonis.Win32.Vss
     End Interface
 
     Public Interface IVssBackupComponents
+        Inherits IDisposable
         Sub InitializeForBackup(ByVal xml As String)
         Sub SetContext(ByVal context As VssSnapshotContext)
         Function QuerySnapshots() As IEnumerable(Of VssSnapshotProperties)
@@ -44,6 +45,9 @@ Namespace Alphaleonis.Win32.Vss
         End Sub
 
         Public Sub SetContext(ByVal context As VssSnapshotContext) Implements IVssBackupComponents.SetContext
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
         Public Function QuerySnapshots() As IEnumerable(Of VssSnapshotProperties) Implements IVssBackupComponents.QuerySnapshots
