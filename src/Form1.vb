@@ -20,12 +20,12 @@ Public Class Form1
         Dim osName As String = Nothing
         Dim Query As String = "SELECT * FROM Win32_OperatingSystem"
         Dim Search As New ManagementObjectSearcher(Query)
-        For Each envVar As ManagementObject In Search.Get()
-            osName = envVar.Properties("Caption").Value.ToString().Trim()
+        For Each operatingSystem As ManagementObject In Search.Get()
+            osName = operatingSystem.Properties("Caption").Value.ToString().Trim()
             Console.WriteLine(osName)
             lblOSName.Text = osName
             Exit For
-        Next envVar
+        Next operatingSystem
 
         ' Server mode is decided once, from "Server" in the OS caption. It fixes the columns, the
         ' list button used and which buttons exist for the session.
@@ -140,8 +140,8 @@ Public Class Form1
             Dim mc As New ManagementClass("root\default:SystemRestore")
             Dim moc As ManagementObjectCollection = mc.GetInstances()
             For Each mo As ManagementObject In moc
-                Dim WMIRestoreCresationTime As String = mo.GetPropertyValue("CreationTime").ToString
-                Dim WMICreationDate As DateTime = ManagementDateTimeConverter.ToDateTime(WMIRestoreCresationTime)
+                Dim WMIRestoreCreationTime As String = mo.GetPropertyValue("CreationTime").ToString
+                Dim WMICreationDate As DateTime = ManagementDateTimeConverter.ToDateTime(WMIRestoreCreationTime)
                 DateTimeDif = DateAndTime.DateDiff(DateInterval.Second, WMICreationDate, Snapshotdatetime)
                 ' DateDiff counts seconds from the WMI restore point's creation to the snapshot's
                 ' creation, so only snapshots made 0 to 60 seconds after a restore point are
