@@ -121,14 +121,12 @@ Public Class Form1
         backupComponents.SetContext(VssSnapshotContext.All)
 
         For Each snapshotProperties As VssSnapshotProperties In backupComponents.QuerySnapshots()
-            Dim snapshotId As New Guid()
             Dim Snapshotdatetime As New DateTime()
             Dim SnapshotDescription As String = ""
             Dim sequenceNumber As Integer = 0
             Dim restorePointType As String = ""
             Dim driveLetter As String = ""
             Dim snapshotPath As String = ""
-            snapshotId = snapshotProperties.SnapshotId
             Snapshotdatetime = snapshotProperties.CreationTimestamp
             snapshotPath = snapshotProperties.SnapshotDeviceObject
 
@@ -222,9 +220,7 @@ Public Class Form1
         backupComponents.Dispose()
 
         ' Resort when items added
-        Dim sort_order As SortOrder
-        sort_order = SortOrder.Descending
-        lvRestorePoints.ListViewItemSorter = New ListViewComparer(0, sort_order)
+        lvRestorePoints.ListViewItemSorter = New ListViewComparer(0, SortOrder.Descending)
         lvRestorePoints.Sort()
 
         GetDiskSpaceUsedByRestorePoints()
@@ -272,9 +268,7 @@ Public Class Form1
         backupComponents.Dispose()
 
         ' Resort when items added
-        Dim sort_order As SortOrder
-        sort_order = SortOrder.Descending
-        lvRestorePoints.ListViewItemSorter = New ListViewComparer(0, sort_order)
+        lvRestorePoints.ListViewItemSorter = New ListViewComparer(0, SortOrder.Descending)
         lvRestorePoints.Sort()
 
         GetDiskSpaceUsedByRestorePoints()
@@ -497,7 +491,6 @@ Public Class Form1
         Dim path As New ManagementPath("SystemRestore")
         Dim options As New ObjectGetOptions()
         Dim management_obj As New ManagementClass(scope, path, options)
-        Dim inputParams As ManagementBaseObject = management_obj.GetMethodParameters("Enable")
         ' Protection state is re-read from the registry afterwards, not taken from this call's
         ' result.
         management_obj.InvokeMethod("Enable", New Object() {SystemDrive})
@@ -512,7 +505,6 @@ Public Class Form1
         Dim path As New ManagementPath("SystemRestore")
         Dim options As New ObjectGetOptions()
         Dim management_obj As New ManagementClass(scope, path, options)
-        Dim inputParams As ManagementBaseObject = management_obj.GetMethodParameters("Disable")
         management_obj.InvokeMethod("Disable", New Object() {SystemDrive})
 
         'Check Restore state
@@ -614,7 +606,6 @@ Public Class Form1
         ' Get the amount of disk space used by restore points
         Dim VSSSpaceUsed As Int64 = Nothing
         Dim VSSSpaceAllocated As Decimal = Nothing
-        Dim driveLetter As String = ""
         Try
             Dim objShadowStorage As New ManagementClass("Win32_ShadowStorage")
             Dim colShadowStorage As ManagementObjectCollection = objShadowStorage.GetInstances

@@ -125,10 +125,6 @@ Namespace System.Management
             Return New ManagementObjectCollection(WmiFolder(nameSpacePath, className))
         End Function
 
-        Public Function GetMethodParameters(ByVal methodName As String) As ManagementBaseObject
-            Return New ManagementBaseObject()
-        End Function
-
         ' Hands the call to the class's provider, as WMI does.
         Public Function InvokeMethod(ByVal methodName As String, ByVal args As Object()) As Object
             Return CallByName(WindowsStandIn.Machine.Provider(className), methodName, CallType.Method, args)
