@@ -1,11 +1,11 @@
 Imports Microsoft.Win32
 
-''' <summary>One test a job (J1 to J12 of the design), through Form1 as the program shows it.</summary>
+''' <summary>One test a job, through Form1 as the program shows it.</summary>
 Public Class JobTests
     Inherits MachineTest
 
     <Fact>
-    Public Sub J1_StartOnClient()
+    Public Sub StartOnClient()
         Start()
         Assert.Equal("Microsoft Windows 10 Pro", Ctl(Of Label)("lblOSName").Text)
         Assert.Equal("Enabled", Ctl(Of Label)("lblSystemRestoreEnabledDisabled").Text)
@@ -16,7 +16,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J1_StartOnServer()
+    Public Sub StartOnServer()
         WriteInstance("wmi/root/cimv2/Win32_OperatingSystem/0", "Caption=Microsoft Windows Server 2019 Standard")
         Start()
         Assert.Equal(4, Ctl(Of ListView)("lvRestorePoints").Columns.Count)
@@ -28,7 +28,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J2_ListRestorePoints()
+    Public Sub ListRestorePoints()
         Start()
         Click("btnListSystemRestore")
         Assert.Equal({"2|C:|System Checkpoint|Before driver update", "1|C:|Application Install|Installed Example App"}, Rows())
@@ -36,7 +36,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_ListShadowCopies()
+    Public Sub ListShadowCopies()
         WriteInstance("wmi/root/cimv2/Win32_OperatingSystem/0", "Caption=Microsoft Windows Server 2019 Standard")
         Start()
         Click("btnListShadowCopy")
@@ -45,7 +45,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J4_DiskSpaceSumsEveryShadowStorage()
+    Public Sub DiskSpaceSumsEveryShadowStorage()
         WriteInstance("wmi/root/cimv2/Win32_ShadowStorage/d", "UsedSpace=536870912", "MaxSpace=1099511627776")
         Start()
         Click("btnListSystemRestore")
@@ -54,7 +54,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_MountLinksTheSnapshotAndOpensExplorer()
+    Public Sub MountLinksTheSnapshotAndOpensExplorer()
         Start()
         Click("btnListSystemRestore")
         SelectRow(1)
@@ -66,7 +66,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_UnmountRemovesOnlyTheLink()
+    Public Sub UnmountRemovesOnlyTheLink()
         Start()
         Click("btnListSystemRestore")
         SelectRow(1)
@@ -79,7 +79,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J7_DeleteRemovesTheRestorePoint()
+    Public Sub DeleteRemovesTheRestorePoint()
         Start()
         Click("btnListSystemRestore")
         SelectRow(1)
@@ -91,14 +91,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J8_LaunchSystemProtection()
+    Public Sub LaunchSystemProtection()
         Start()
         Click("btnLaunchSystemProtection")
         Assert.Contains("RunDll32.exe shell32.dll,Control_RunDLL sysdm.cpl,,4", StandInLog("RunDll32.exe"))
     End Sub
 
     <Fact>
-    Public Sub J9_CreateRestorePoint()
+    Public Sub CreateRestorePoint()
         Start()
         AnswerNextDialog("OK", "before update")
         Click("btnCreateSystemRestore")
@@ -108,7 +108,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J10_EnableSystemRestore()
+    Public Sub EnableSystemRestore()
         Registry.SetValue(SystemRestoreKey, "RPSessionInterval", 0)
         Start()
         Click("btnEnableSystemRestore")
@@ -118,7 +118,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J11_DisableSystemRestore()
+    Public Sub DisableSystemRestore()
         Start()
         Click("btnDisableSystemRestore")
         Assert.Equal("Disabled", Ctl(Of Label)("lblSystemRestoreEnabledDisabled").Text)
@@ -128,7 +128,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J12_RestoreRequestsTheRestart()
+    Public Sub RestoreRequestsTheRestart()
         Start()
         Click("btnListSystemRestore")
         SelectRow(0)
